@@ -157,7 +157,6 @@ Partial Class Form1
         'BLTSerialPort
         '
         Me.BLTSerialPort.BaudRate = 115200
-        Me.BLTSerialPort.ParityReplace = CType(0, Byte)
         Me.BLTSerialPort.PortName = "COM0"
         Me.BLTSerialPort.ReadBufferSize = 1024
         Me.BLTSerialPort.ReadTimeout = 500
