@@ -510,10 +510,6 @@ Public Class Form1
         PressureValues(PressureIndex) = sampleValue
         TextBox1.Text = (PressureIndex).ToString
         BoxSample.Refresh()
-        ' Refresh paints at once, so BoxPressure shows the raw sample divided by pixels_per_mB
-        ' before the value is rescaled to pixels below. For example, 155 / 31 gives 5.0. Moving
-        ' the scaling above this call changes what the box shows.
-        BoxPressure.Refresh()
         PressureValuesPrint(PressureIndex) = PressureValues(PressureIndex)              'measured pressure value, no bit shifting needed
         ' The same sample is scaled twice: screen pixels use y_axis_segment and print pixels use
         ' y_axis6fix (252 / 6 = 42). With a segment of 60 and 31 pixels per mBar, 155 gives 155 ×
@@ -530,6 +526,8 @@ Public Class Form1
             PressureValues(PressureIndex) = y_axis_segment * Pressure_Level             'lees waarde begrenzen
             PressureValuesPrint(PressureIndex) = y_axis_fix                             'max waarde op tray instellen
         End If
+        ' BoxPressure shows the scaled value in segments, so a later repaint shows the same mBar.
+        BoxPressure.Refresh()
         If (PressureIndex > 1) Then
             ' x grows by scaleFactor per sample. With 1.717, index 300 lands at 515 px, the right
             ' edge of a 515 px wide chart.
@@ -1082,7 +1080,7 @@ Public Class Form1
         Dim disText As String
         Dim newFont As Font = New Font("tahoma", FontSize_Boxes, FontStyle.Regular)
         Dim newBrush As SolidBrush = New SolidBrush(Color.Red)
-        disText = ((CDbl(PressureValues(PressureIndex)) / pixels_per_mB)).ToString("0.0")
+        disText = ((CDbl(PressureValues(PressureIndex)) / y_axis_segment)).ToString("0.0")
         e.Graphics.DrawString(disText, newFont, newBrush, x_box_offset_in, y_box_offset_in)
     End Sub
     Private Sub BoxTime_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles BoxTime.Paint
