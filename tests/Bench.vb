@@ -113,6 +113,21 @@ Friend Class Bench
         WaitFor(Function() Enabled("StartButton"))
     End Sub
 
+    ''' <summary>Start, as the user clicks it: the tester receives 0x16.</summary>
+    Public Sub StartRun()
+        Click("StartButton")
+        Assert.Equal({CByte(&H16)}, Receive(1))
+    End Sub
+
+    ''' <summary>A '#' record from the tester: index and value, high bytes first.</summary>
+    Public Sub Record(ByVal index As Integer, ByVal value As Integer)
+        Tester.Write(35, CByte(index >> 8), CByte(index And 255), CByte(value >> 8), CByte(value And 255))
+    End Sub
+
+    Public Function Status(ByVal text As String) As Boolean
+        Return WaitFor(Function() CStr(Member("StatusText")) = text)
+    End Function
+
     Public Sub Dispose() Implements IDisposable.Dispose
         closer.Stop()
         If Not Form.IsDisposed Then Form.Dispose()
