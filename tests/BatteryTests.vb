@@ -23,20 +23,4 @@ Public Class BatteryTests
             Assert.True(b.WaitFor(AddressOf b.Closed))
         End Using
     End Sub
-
-    <Fact>
-    Public Sub Version2017UsesItsOwnScale()
-        Using b As New Bench(savedPort:=5, port:=5)
-            b.Show()
-            b.Receive(14)
-            b.Tester.Write(12, 80)
-            Assert.True(b.WaitFor(Function() b.Enabled("StartButton")))
-            b.StartRun()
-            b.Tester.Write(11, 30)
-            Assert.True(b.Status("battery low"))
-            Assert.Empty(b.Messages)
-            b.Record(1, 245)
-            Assert.True(b.WaitFor(Function() CType(b.Member("PressureValues"), UShort())(1) = 300))
-        End Using
-    End Sub
 End Class

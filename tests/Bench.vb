@@ -53,11 +53,6 @@ Friend Class Bench
         Return False
     End Function
 
-    ''' <summary>Runs the message loop for this long.</summary>
-    Public Sub Pump(ByVal seconds As Double)
-        WaitFor(Function() False, seconds)
-    End Sub
-
     ''' <summary>The bytes that the form sent, read while its message loop runs.</summary>
     Public Function Receive(ByVal count As Integer, Optional ByVal seconds As Double = 15) As Byte()
         Dim got As New List(Of Byte)

@@ -68,12 +68,14 @@ Public Class ConnectionTests
             b.Receive(14)
             b.Tester.Write(12, 80)
             Assert.True(b.WaitFor(Function() b.Enabled("StartButton")))
-            Assert.Equal(2017, b.Member("hardwareVersion"))
-            Assert.Equal(49US, b.Member("pixels_per_mB"))
-            Assert.Equal(35S, b.Member("MinBatteryValue_Prior"))
+            b.StartRun()
+            b.Tester.Write(11, 30)
+            Assert.True(b.Status("battery low"))
+            Assert.Empty(b.Messages)
+            b.Record(1, 245)
+            Assert.True(b.WaitFor(Function() CType(b.Member("PressureValues"), UShort())(1) = 300))
         End Using
     End Sub
-
     <Fact>
     Public Sub SixNacksEndInError2AfterFiveResends()
         Using b As New Bench(savedPort:=5, port:=5)

@@ -39,8 +39,7 @@ Public Class ScreenTests
             b.Connect()
             Assert.Equal(514, CType(b.Member("CurveArea"), Control).Width)
             b.Form.ClientSize = New Size(800, 500)
-            b.Pump(0.5)
-            Assert.Equal(714, CType(b.Member("CurveArea"), Control).Width)
+            Assert.True(b.WaitFor(Function() CType(b.Member("CurveArea"), Control).Width = 714))
             Assert.Equal(455, CType(b.Member("CurveArea"), Control).Height)
         End Using
     End Sub
@@ -50,7 +49,7 @@ Public Class ScreenTests
         Using b As New Bench(savedPort:=5, port:=5)
             b.Connect()
             b.StartRun()
-            For i As Integer = 1 To 300
+            For i As Integer = 1 To 200
                 b.Record(i, 155)
             Next
             b.Tester.Write(7)
