@@ -7,7 +7,7 @@ Imports Tester
 ''' <summary>
 ''' One run of Form1 as the program makes and shows it, in a working directory of its own, with the
 ''' test playing the tester at the far end of a pseudo-terminal. Message boxes that the form shows
-''' are read into Messages and closed.
+''' are read into Messages (their captions) and closed.
 ''' </summary>
 Friend Class Bench
     Implements IDisposable
@@ -35,8 +35,7 @@ Friend Class Bench
     Private Sub closer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles closer.Tick
         For Each box As Form In Application.OpenForms.Cast(Of Form).ToArray()
             If box IsNot Form Then
-                Dim text As FieldInfo = box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
-                Messages.Add(box.Text & "|" & If(text Is Nothing, "", CStr(text.GetValue(box))))
+                Messages.Add(box.Text)
                 box.Close()
             End If
         Next
