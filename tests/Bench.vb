@@ -99,13 +99,31 @@ Friend Class Bench
         GetType(Control).GetMethod(handler, BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, {args.GetType()}, Nothing).Invoke(target, {args})
     End Sub
 
+    ''' <summary>The tester answers the settings; True once the main screen enables Start.</summary>
+    Public Function Answer(ByVal ParamArray reply() As Byte) As Boolean
+        Tester.Write(reply)
+        Return WaitFor(Function() Enabled("StartButton"))
+    End Function
+
     ''' <summary>Saved port number: the tester answers the settings with this battery byte.</summary>
     Public Sub Connect(Optional ByVal battery As Byte = 230)
         Show()
         Receive(14)
-        Tester.Write(battery)
-        WaitFor(Function() Enabled("StartButton"))
+        Answer(battery)
     End Sub
+
+    ''' <summary>Auto, as the user clicks it on the COM panel, over ports named as Windows names them.</summary>
+    Public Sub AutoProbe(ByVal ParamArray ports() As String)
+        WaitFor(Function() Visible("COMPanel"))
+        SetMember("COMname", ports)
+        SetMember("noofCOM", ports.Length)
+        CType(Member("COMButAut"), Button).PerformClick()
+    End Sub
+
+    ''' <summary>The plotted value of a sample, in chart pixels.</summary>
+    Public Function Plotted(ByVal index As Integer) As UShort
+        Return CType(Member("PressureValues"), UShort())(index)
+    End Function
 
     ''' <summary>Start, as the user clicks it: the tester receives 0x16.</summary>
     Public Sub StartRun()

@@ -7,8 +7,7 @@ Public Class ConnectionTests
         Using b As New Bench(savedPort:=5, port:=5)
             b.Show()
             Assert.Equal(SettingsFrame, b.Receive(14))
-            b.Tester.Write(230)
-            Assert.True(b.WaitFor(Function() b.Enabled("StartButton")))
+            Assert.True(b.Answer(230))
             Assert.False(b.Visible("LogoBox"))
             Assert.True(b.Visible("LedBoxGreen"))
             Assert.True(b.Visible("CurveArea"))
@@ -25,8 +24,7 @@ Public Class ConnectionTests
             Assert.Equal({CByte(&H14)}, b.Receive(1))
             Assert.Equal(SettingsFrame, b.Receive(14))
             Assert.False(IO.File.Exists("COMx.ini"))
-            b.Tester.Write(230)
-            Assert.True(b.WaitFor(Function() b.Enabled("StartButton")))
+            Assert.True(b.Answer(230))
             Assert.Equal({CByte(6)}, IO.File.ReadAllBytes("COMx.ini"))
         End Using
     End Sub
@@ -35,15 +33,11 @@ Public Class ConnectionTests
     Public Sub AutoTakesThePortThatEchoesTheProbe()
         Using b As New Bench(port:=4)
             b.Show()
-            b.WaitFor(Function() b.Visible("COMPanel"))
-            b.SetMember("COMname", New String() {"COM3", "COM4"})
-            b.SetMember("noofCOM", 2)
-            CType(b.Member("COMButAut"), Button).PerformClick()
+            b.AutoProbe("COM3", "COM4")
             Assert.Equal({CByte(&H1C)}, b.Receive(1))
             b.Tester.Write(&H1C)
             Assert.Equal(SettingsFrame, b.Receive(14))
-            b.Tester.Write(230)
-            Assert.True(b.WaitFor(Function() b.Enabled("StartButton")))
+            Assert.True(b.Answer(230))
             Assert.Equal({CByte(4)}, IO.File.ReadAllBytes("COMx.ini"))
         End Using
     End Sub
@@ -52,10 +46,7 @@ Public Class ConnectionTests
     Public Sub AutoWithoutAnsweringPortEndsInError15()
         Using b As New Bench(port:=3)
             b.Show()
-            b.WaitFor(Function() b.Visible("COMPanel"))
-            b.SetMember("COMname", New String() {"COM3"})
-            b.SetMember("noofCOM", 1)
-            CType(b.Member("COMButAut"), Button).PerformClick()
+            b.AutoProbe("COM3")
             Assert.True(b.Message(15))
             Assert.True(b.WaitFor(AddressOf b.Closed))
         End Using
@@ -66,14 +57,13 @@ Public Class ConnectionTests
         Using b As New Bench(savedPort:=5, port:=5)
             b.Show()
             b.Receive(14)
-            b.Tester.Write(12, 80)
-            Assert.True(b.WaitFor(Function() b.Enabled("StartButton")))
+            Assert.True(b.Answer(12, 80))
             b.StartRun()
             b.Tester.Write(11, 30)
             Assert.True(b.Status("battery low"))
             Assert.Empty(b.Messages)
             b.Record(1, 245)
-            Assert.True(b.WaitFor(Function() CType(b.Member("PressureValues"), UShort())(1) = 300))
+            Assert.True(b.WaitFor(Function() b.Plotted(1) = 300))
         End Using
     End Sub
     <Fact>

@@ -6,7 +6,7 @@ Public Class ControlTests
             b.Connect()
             b.StartRun()
             b.Record(1, 155)
-            Assert.True(b.WaitFor(Function() CType(b.Member("PressureValues"), UShort())(1) = 300))
+            Assert.True(b.WaitFor(Function() b.Plotted(1) = 300))
             b.Click("StopButton")
             Assert.Equal({CByte(&H18)}, b.Receive(1))
             Assert.True(b.Status("terminate!"))
