@@ -95,8 +95,8 @@ Public Class Form1
     ''' Sized when the form is built, while max_sample_number is still 400, so each array has 401
     ''' slots (0 to 400).
     ''' </summary>
-    Private PressureValues(max_sample_number) As UInt16                             'list with the measured values
-    Private PressureValuesPrint(max_sample_number) As UInt16                        'list with the measured values
+    Private PressureValues(max_sample_number) As Integer                            'list with the measured values
+    Private PressureValuesPrint(max_sample_number) As Integer                       'list with the measured values
     Private MinPressureValue As Double                                              'measured minimum value
     Private PressureIndex As UInt16                                                 'position in array
     Private exit_seconds As UInt16                                                  'teller: after 9 minutes, we send a shut down signal to the unit
@@ -514,7 +514,7 @@ Public Class Form1
         ' The same sample is scaled twice: screen pixels use y_axis_segment and print pixels use
         ' y_axis6fix (252 / 6 = 42). With a segment of 60 and 31 pixels per mBar, 155 gives 155 ×
         ' 60 \ 31 = 300 on screen and 155 × 42 \ 31 = 210 on paper. The multiply is done in
-        ' UInt16, so the product must stay below 65536.
+        ' Integer, so a raw value up to 65535 is scaled and then clamped below.
         PressureValues(PressureIndex) *= y_axis_segment
         PressureValuesPrint(PressureIndex) *= y_axis6fix                                'measured pressure value, no bit shifting needed
         PressureValues(PressureIndex) \= pixels_per_mB                                  'pixels based on a pressure resolution of 1mBar

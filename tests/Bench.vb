@@ -122,7 +122,7 @@ Friend Class Bench
 
     ''' <summary>The plotted value of a sample, in chart pixels.</summary>
     Public Function Plotted(ByVal index As Integer) As UShort
-        Return CType(Member("PressureValues"), UShort())(index)
+        Return CUShort(CType(Member("PressureValues"), Integer())(index))
     End Function
 
     ''' <summary>Start, as the user clicks it: the tester receives 0x16.</summary>
