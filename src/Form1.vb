@@ -757,7 +757,7 @@ Public Class Form1
                 End If
             End If
         End If
-        If (timeoutCounter = timeoutMax) Then
+        If (timeoutCounter = timeoutMax And Not testerFound) Then
             If (BLTSerialPort.IsOpen) Then BLTSerialPort.Close()
             testCOM = False
             timeoutCounter = 0

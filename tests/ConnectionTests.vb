@@ -35,6 +35,7 @@ Public Class ConnectionTests
             b.Show()
             b.AutoProbe("COM3", "COM4")
             Assert.Equal({CByte(&H1C)}, b.Receive(1))
+            Assert.True(b.WaitFor(Function() CInt(b.Member("timeoutCounter")) = 4))
             b.Tester.Write(&H1C)
             Assert.Equal(SettingsFrame, b.Receive(14))
             Assert.True(b.Answer(230))
