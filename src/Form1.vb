@@ -644,12 +644,12 @@ Public Class Form1
     ''' OpenOrCreate does not truncate, but writing byte 0 is enough for a one-byte file.
     ''' </summary>
     Private Sub Write_COMport()                                         'COMx file opslaan
-        Dim fsCOM As New FileStream("COMx.ini", FileMode.OpenOrCreate)
         Dim comArray(1) As Byte
         Try                                                             'open file selection window, and handle errors
-            comArray(0) = (COMvalue)
-            fsCOM.Write(comArray, 0, 1)
-            fsCOM.Close()
+            Using fsCOM As New FileStream("COMx.ini", FileMode.OpenOrCreate)
+                comArray(0) = (COMvalue)
+                fsCOM.Write(comArray, 0, 1)
+            End Using
         Catch ex As Exception
             ErrorScreen_And_Close(12) 'error in writing COMx.ini file
         End Try
@@ -794,6 +794,7 @@ Public Class Form1
         ' Saving only after a reply keeps a port that never answered out of COMx.ini.
         If (COMisSelected) Then
             Write_COMport()
+            If (ErrorState = True) Then Exit Sub                        'error 12 closes the form
             COMisSelected = False
         End If
         LogoBox.Hide()

@@ -30,6 +30,21 @@ Public Class ConnectionTests
     End Sub
 
     <Fact>
+    Public Sub ComPanelChoiceThatCannotBeSavedEndsInError12()
+        Using b As New Bench(port:=6)
+            IO.Directory.CreateDirectory("COMx.ini")
+            b.Show()
+            b.WaitFor(Function() b.Visible("COMPanel"))
+            CType(b.Member("COMportUpDown"), NumericUpDown).Value = 6
+            CType(b.Member("COMButton"), Button).PerformClick()
+            b.Receive(15)
+            b.Tester.Write(230)
+            Assert.True(b.Message(12))
+            Assert.True(b.WaitFor(AddressOf b.Closed))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub AutoTakesThePortThatEchoesTheProbe()
         Using b As New Bench(port:=4)
             b.Show()
