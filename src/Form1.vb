@@ -770,7 +770,7 @@ Public Class Form1
     ''' from COMx.ini or a confirmed choice moves on to waiting for the first reply from the device.
     ''' </summary>
     Private Sub makeConnection()
-        If (noofCOM = 0) Then ErrorScreen_And_Close(14) 'before any connection is made without user interference
+        If (noofCOM = 0) Then ErrorScreen_And_Close(14) : Exit Sub 'before any connection is made without user interference
         If (COMportAutodetect) Then
             If (portCounter < noofCOM And Not COMisSelected) Then
                 pingCOMport(portCounter)
@@ -1076,6 +1076,8 @@ Public Class Form1
         Dim newFont As Font = New Font("tahoma", FontSize_Boxes, FontStyle.Regular)
         Dim newBrush As SolidBrush = New SolidBrush(Color.Black)
         e.Graphics.DrawString(PressureIndex.ToString, newFont, newBrush, x_box_offset_in, y_box_offset_in)
+        newFont.Dispose()
+        newBrush.Dispose()
     End Sub
     Private Sub BoxPressure_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles BoxPressure.Paint
         Dim disText As String
@@ -1083,6 +1085,8 @@ Public Class Form1
         Dim newBrush As SolidBrush = New SolidBrush(Color.Red)
         disText = ((CDbl(PressureValues(PressureIndex)) / y_axis_segment)).ToString("0.0")
         e.Graphics.DrawString(disText, newFont, newBrush, x_box_offset_in, y_box_offset_in)
+        newFont.Dispose()
+        newBrush.Dispose()
     End Sub
     Private Sub BoxTime_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles BoxTime.Paint
         Dim disText As String
@@ -1141,8 +1145,8 @@ Public Class Form1
             ext = "png"
         End If
         Try
-            fs = New FileStream("logo." & ext, FileMode.Open, FileAccess.Read)
-            LogoBox.Image = System.Drawing.Image.FromStream(fs)
+            fs = New FileStream(Application.StartupPath & "/logo." & ext, FileMode.Open, FileAccess.Read)
+            LogoBox.Image = New Bitmap(System.Drawing.Image.FromStream(fs))
             fs.Close() 'gefixed geheugenprobleem herlezen
         Catch ex As Exception
             LogoBox.Show()
