@@ -125,6 +125,25 @@ Friend Class Bench
         Return CUShort(CType(Member("PressureValues"), Integer())(index))
     End Function
 
+    ''' <summary>True when the box's Paint handler draws just this text, in the boxes' font.</summary>
+    Public Function Shows(ByVal box As String, ByVal text As String, ByVal colour As Drawing.Color) As Boolean
+        Dim control As Control = CType(Member(box), Control)
+        Using painted As New Drawing.Bitmap(control.Width, control.Height), expected As New Drawing.Bitmap(control.Width, control.Height)
+            Using g As Drawing.Graphics = Drawing.Graphics.FromImage(painted)
+                Raise(control, "OnPaint", New PaintEventArgs(g, control.ClientRectangle))
+            End Using
+            Using g As Drawing.Graphics = Drawing.Graphics.FromImage(expected), font As New Drawing.Font("tahoma", CSng(Member("FontSize_Boxes"))), brush As New Drawing.SolidBrush(colour)
+                g.DrawString(text, font, brush, CSng(Member("x_box_offset_in")), CSng(Member("y_box_offset_in")))
+            End Using
+            For x As Integer = 0 To control.Width - 1
+                For y As Integer = 0 To control.Height - 1
+                    If painted.GetPixel(x, y).ToArgb() <> expected.GetPixel(x, y).ToArgb() Then Return False
+                Next
+            Next
+        End Using
+        Return True
+    End Function
+
     ''' <summary>Start, as the user clicks it: the tester receives 0x16.</summary>
     Public Sub StartRun()
         Click("StartButton")

@@ -15,6 +15,7 @@ Public Class MeasureTests
             Assert.Equal(300US, b.Plotted(1))
             Assert.Equal(360US, b.Plotted(2))
             Assert.Equal(360US, b.Plotted(3))
+            Assert.True(b.Shows("BoxPressure", "6.0", Drawing.Color.Red))
             b.Tester.Write(4)
             Assert.True(b.Status("measuring"))
             Assert.Equal(b.Member("PrgBarMaxVal"), CUShort(CInt(b.Member("statusCounter"))))
