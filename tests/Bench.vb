@@ -112,6 +112,13 @@ Friend Class Bench
         Answer(battery)
     End Sub
 
+    ''' <summary>The port number entered on the COM panel and OK clicked, as the user does.</summary>
+    Public Sub ChoosePort(ByVal port As Integer)
+        WaitFor(Function() Visible("COMPanel"))
+        CType(Member("COMportUpDown"), NumericUpDown).Value = port
+        CType(Member("COMButton"), Button).PerformClick()
+    End Sub
+
     ''' <summary>Auto, as the user clicks it on the COM panel, over ports named as Windows names them.</summary>
     Public Sub AutoProbe(ByVal ParamArray ports() As String)
         WaitFor(Function() Visible("COMPanel"))

@@ -18,9 +18,7 @@ Public Class ConnectionTests
     Public Sub ComPanelOpensTheChosenPortAndSavesItOnlyAfterTheTesterAnswered()
         Using b As New Bench(port:=6)
             b.Show()
-            b.WaitFor(Function() b.Visible("COMPanel"))
-            CType(b.Member("COMportUpDown"), NumericUpDown).Value = 6
-            CType(b.Member("COMButton"), Button).PerformClick()
+            b.ChoosePort(6)
             Assert.Equal({CByte(&H14)}, b.Receive(1))
             Assert.Equal(SettingsFrame, b.Receive(14))
             Assert.False(IO.File.Exists("COMx.ini"))
@@ -34,9 +32,7 @@ Public Class ConnectionTests
         Using b As New Bench(port:=6)
             IO.Directory.CreateDirectory("COMx.ini")
             b.Show()
-            b.WaitFor(Function() b.Visible("COMPanel"))
-            CType(b.Member("COMportUpDown"), NumericUpDown).Value = 6
-            CType(b.Member("COMButton"), Button).PerformClick()
+            b.ChoosePort(6)
             b.Receive(15)
             b.Tester.Write(230)
             Assert.True(b.Message(12))
