@@ -390,10 +390,10 @@ Public Class Form1
         End While
     End Sub
     Private Sub Beam_Device_Settings()
-        Const mousePol As UInt16 = &HFFFF
+        Const crcPreset As UInt16 = &HFFFF
         Dim idx, jdx As Byte
-        Dim Polynoom As UInt16 = mousePol
-        Dim mouseDevice(13) As Byte
+        Dim crc As UInt16 = crcPreset
+        Dim settingsFrame(13) As Byte
         ' Both buffers are discarded first, so a reply still queued from an earlier attempt is not
         ' taken as the answer to this frame.
         BLTSerialPort.DiscardOutBuffer()
@@ -404,41 +404,41 @@ Public Class Form1
             ErrorScreen_And_Close(6)    'COMportError
             Exit Sub
         End Try
-        mouseDevice(0) = 10             'data length waardes tussen 0 en 33
-        mouseDevice(1) = 5              'x_axis_seconds
-        mouseDevice(2) = 1              'pressure unit switched off after idle rests
-        mouseDevice(3) = 60             'samples per second
-        mouseDevice(4) = 5              'mins_to_pressureunit_off
-        mouseDevice(5) = 10             'mins_to_stop
-        mouseDevice(6) = 5              '4.5sec to display error
+        settingsFrame(0) = 10           'data length waardes tussen 0 en 33
+        settingsFrame(1) = 5            'x_axis_seconds
+        settingsFrame(2) = 1            'pressure unit switched off after idle rests
+        settingsFrame(3) = 60           'samples per second
+        settingsFrame(4) = 5            'mins_to_pressureunit_off
+        settingsFrame(5) = 10           'mins_to_stop
+        settingsFrame(6) = 5            '4.5sec to display error
         ' This byte is whatever DisplayBatteryIndicator last left in MinBatteryValue_Prior: 204
         ' until that method runs, and 35 after it runs on hardware version 2017. It is narrowed to
         ' a byte, so it must stay within 0 to 255.
-        mouseDevice(7) = MinBatteryValue_Prior '4 volt.. low cap.. turn light off 
-        mouseDevice(8) = 33             'spare one
-        mouseDevice(9) = 10             'spare two
+        settingsFrame(7) = MinBatteryValue_Prior '4 volt.. low cap.. turn light off 
+        settingsFrame(8) = 33           'spare one
+        settingsFrame(9) = 10           'spare two
         For idx = 1 To 9                'calculate the cycled redundant value and add.
             ' This is a CRC-16 with polynomial 0x1021, most significant bit first, start value
             ' 0xFFFF and a final inversion. It runs over bytes 1 to 9 only, so the length byte 0
             ' is not covered. Any settings byte added or moved must stay inside this range to be
             ' covered.
-            Polynoom = (CUShort(mouseDevice(idx)) << 8) Xor Polynoom
+            crc = (CUShort(settingsFrame(idx)) << 8) Xor crc
             For jdx = 0 To 7
-                If (Polynoom And &H8000) > 0 Then
-                    Polynoom = (Polynoom << 1) Xor &H1021
+                If (crc And &H8000) > 0 Then
+                    crc = (crc << 1) Xor &H1021
                 Else
-                    Polynoom = Polynoom << 1
+                    crc = crc << 1
                 End If
             Next
         Next
-        Polynoom = Polynoom Xor &HFFFF
+        crc = crc Xor &HFFFF
         ' The checksum goes out high byte first, then low byte, then the end byte. The frame is 13
         ' bytes, so slot 13 of the 14-byte array is never sent.
-        mouseDevice(10) = CByte((Polynoom And &HFF00) >> 8)
-        mouseDevice(11) = CByte(Polynoom And &HFF)
-        mouseDevice(12) = &H1F          'endbyte LF
+        settingsFrame(10) = CByte((crc And &HFF00) >> 8)
+        settingsFrame(11) = CByte(crc And &HFF)
+        settingsFrame(12) = &H1F        'endbyte LF
         Try
-            BLTSerialPort.Write(mouseDevice, 0, 13)
+            BLTSerialPort.Write(settingsFrame, 0, 13)
         Catch ex As Exception
             ErrorScreen_And_Close(6)    'COMportError
         End Try
