@@ -182,7 +182,7 @@ Public Class Form1
         ' The body is 32 px wide with a 4 × 9 px tip on its right edge. The whole 36 × 18 area is
         ' cleared first, so a lower reading leaves no trace of the old fill.
         Dim nipple As UInt16 = BatteryLength - BatteryNippleX
-        BatteryIndicator.FillRectangle(myBatteryBrush, 0, 0, 36, 18)
+        BatteryIndicator.FillRectangle(myBatteryBrush, 0, 0, BatteryLength, BatteryHeight)
         BatteryIndicator.DrawRectangle(BatPen, 0, 0, nipple - 1, BatteryHeight - 1)
         BatteryIndicator.DrawRectangle(BatPen, nipple - 1, 4, 4, 9)
         BoxBattery.Image = BatteryGraph
@@ -405,9 +405,9 @@ Public Class Form1
             Exit Sub
         End Try
         settingsFrame(0) = 10           'data length waardes tussen 0 en 33
-        settingsFrame(1) = 5            'x_axis_seconds
+        settingsFrame(1) = x_axis_seconds
         settingsFrame(2) = 1            'pressure unit switched off after idle rests
-        settingsFrame(3) = 60           'samples per second
+        settingsFrame(3) = samplesPerSecond
         settingsFrame(4) = 5            'mins_to_pressureunit_off
         settingsFrame(5) = 10           'mins_to_stop
         settingsFrame(6) = 5            '4.5sec to display error
@@ -415,8 +415,8 @@ Public Class Form1
         ' until that method runs, and 35 after it runs on hardware version 2017. It is narrowed to
         ' a byte, so it must stay within 0 to 255.
         settingsFrame(7) = MinBatteryValue_Prior '4 volt.. low cap.. turn light off 
-        settingsFrame(8) = 33           'spare one
-        settingsFrame(9) = 10           'spare two
+        settingsFrame(8) = spare_one
+        settingsFrame(9) = spare_two
         For idx = 1 To 9                'calculate the cycled redundant value and add.
             ' This is a CRC-16 with polynomial 0x1021, most significant bit first, start value
             ' 0xFFFF and a final inversion. It runs over bytes 1 to 9 only, so the length byte 0
@@ -1162,12 +1162,12 @@ Public Class Form1
         x_frame_pix_max = (x_pix_max - x_pix_offset) - (x_frame_pix_max_marge_right)                  'the x frame on the screen
         y_frame_pix_max = (y_pix_max - y_pix_offset) - (y_frame_pix_max_marge_top)                    'the y frame on the screen
         x_axis_segment = x_frame_pix_max \ x_frame_tags
-        y_axis_segment = y_frame_pix_max \ 6
+        y_axis_segment = y_frame_pix_max \ Pressure_Level
         ' The pressure arrays were sized with 400 before this runs and keep their 401 slots; only
         ' the x scaling uses 300.
         max_sample_number = 300
         x_axis_max = x_pix_offset + (x_axis_segment * x_axis_seconds)                   'the x frame on the screen
-        y_frame_top_pos = (y_pix_max - y_pix_offset) - (6 * y_axis_segment)             'the y frame on the screen
+        y_frame_top_pos = (y_pix_max - y_pix_offset) - (Pressure_Level * y_axis_segment) 'the y frame on the screen
         'axis settings
         y_axis = y_axis_segment * Pressure_Level
         x_axis = x_axis_segment * x_frame_tags
@@ -1176,9 +1176,9 @@ Public Class Form1
         ' The print frame is fixed and independent of the window: 400 × 252 px, giving 80 px per
         ' second and 42 px per y unit.
         x_axis_fix = 400
-        x_axis5fix = CUShort(x_axis_fix / 5)
+        x_axis5fix = CUShort(x_axis_fix / x_frame_tags)
         y_axis_fix = 252
-        y_axis6fix = CUShort(y_axis_fix / 6)
+        y_axis6fix = CUShort(y_axis_fix / Pressure_Level)
     End Sub
     Private Sub Locations()
         'panel0
@@ -1254,13 +1254,13 @@ Public Class Form1
         BoxStatus.Location = New Point(x_pix_offset + status_xspace, 3)
         BoxStatus.Size = New Size(95, 17)
         BoxSample.Location = New Point(x_box_offset, 18)
-        BoxSample.Size = New Size(35, 16)
+        BoxSample.Size = New Size(x_box_length, y_box_length)
         BoxPressure.Location = New Point(x_box_offset, 56)
-        BoxPressure.Size = New Size(35, 16)
+        BoxPressure.Size = New Size(x_box_length, y_box_length)
         BoxTime.Location = New Point(x_box_offset, 94)
-        BoxTime.Size = New Size(35, 16)
+        BoxTime.Size = New Size(x_box_length, y_box_length)
         BoxBattery.Location = New Point(x_box_offset, 132)
-        BoxBattery.Size = New Size(36, 18)
+        BoxBattery.Size = New Size(BatteryLength, BatteryHeight)
         Display_Status(10)
         ' Lets the space key reach Form1_KeyPress even while a child control has focus.
         Me.KeyPreview = True
