@@ -347,8 +347,8 @@ Public Class Form1
             batteryVoltage = 2.4000000953674316 / (MaxBattery_Full - MinBatteryValue_Down)
             batteryVoltage = 3.5999999046325684 + (batteryReading - MinBatteryValue_Down) * batteryVoltage
             If (batteryReading > MaxBattery_New) Then batteryReading = MaxBattery_New
-            batteryLoad = CDbl(batteryReading) / MaxBattery_New
-            TextBox1.Text = "V: " & (batteryVoltage * 1).ToString("0.0") & " Now: " & (batteryReading).ToString & " Full: " & (batteryMax).ToString
+            batteryLoad = batteryReading / MaxBattery_New
+            TextBox1.Text = "V: " & batteryVoltage.ToString("0.0") & " Now: " & (batteryReading).ToString & " Full: " & (batteryMax).ToString
             Select Case batteryReading
                 Case Is >= 52
                     markBrush = New SolidBrush(Color.FromArgb(160, 0, 100, 0))
@@ -366,7 +366,7 @@ Public Class Form1
             If (batteryReading > MaxBattery_Old) Then batteryReading = MaxBattery_Old
             batteryLoad = ((batteryReading - MinBatteryValue_Down) / (batteryMax))
             TextBox1.Text = "%: " & (batteryLoad * 100).ToString("00.0") & " Now: " & (batteryReading).ToString & " Full: " & (batteryMax).ToString
-            TextBox1.Text = "V: " & (batteryVoltage * 1).ToString("0.0") & " Now: " & (batteryReading).ToString & " Full: " & (batteryMax).ToString
+            TextBox1.Text = "V: " & batteryVoltage.ToString("0.0") & " Now: " & (batteryReading).ToString & " Full: " & (batteryMax).ToString
             Select Case batteryReading
                 Case Is > 225
                     markBrush = New SolidBrush(Color.FromArgb(160, 0, 100, 0))
@@ -482,7 +482,7 @@ Public Class Form1
         ' This is the number of screen pixels per sample, e.g. 103 × 5 = 515 px over 300 samples
         ' gives 1.717. It is computed at each start, so a resize between runs takes effect.
         str_sample_number = (x_axis_segment * x_axis_seconds)                           'how many samples we process on the screen
-        scaleFactor = CDbl(str_sample_number) / CDbl(max_sample_number)                 'scalefactor th print start & end of x-axis of the curvediagram
+        scaleFactor = str_sample_number / max_sample_number                             'scalefactor th print start & end of x-axis of the curvediagram
     End Sub
     Private Sub StartButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles StartButton.Click
         Start_Action()
@@ -594,7 +594,7 @@ Public Class Form1
                         ' level in y-axis units, e.g. 240 / 60 = 4. At 4 or more the LED turns
                         ' green. The certificate is offered only when the cycle was not stopped
                         ' from StopButton.
-                        MinPressureValue = CDbl(PressureValues(PressureIndex)) / y_axis_segment
+                        MinPressureValue = PressureValues(PressureIndex) / y_axis_segment
                         If (MinPressureValue >= 4) Then
                             Set_Led(LedColour.green)
                             If Not breakSent Then CertificateButton.Enabled = True
@@ -623,7 +623,7 @@ Public Class Form1
                         ElseIf (BatteryValue <= MinBatteryValue_Prior) Then '204 dec
                             Display_Status(14)
                             If (BatteryValue <= MinBatteryValue_Alarm) Then '201 dec
-                                MessageBox.Show("Extremely low battery voltage!", " ERROR [" & (5).ToString() & "]")
+                                MessageBox.Show("Extremely low battery voltage!", " ERROR [5]")
                             End If
                         End If
                         If (BatteryValue < 0) Then BatteryValue = 0
@@ -666,7 +666,7 @@ Public Class Form1
         Try                                                             'open file selection window, and handle errors
             fsCOM.Read(comArray, 0, 1)
             fsCOM.Close()
-            portNumber = CByte(comArray(0))
+            portNumber = comArray(0)
             BLTSerialPort.PortName = "COM" & portNumber.ToString
         Catch ex As Exception
             ErrorScreen_And_Close(11) 'error in reading COMx.ini file
@@ -876,7 +876,7 @@ Public Class Form1
                             Beep()
                             exit_seconds = 540                                                  'if no response after 9 minutes -> error
                             If (RetryCount < max_retrycycles) Then
-                                RetryCount += CUShort(1)
+                                RetryCount += 1
                                 TextBox1.Text = "SEND SETTINGS and WAIT ACK " & (RetryCount).ToString
                                 Beam_Device_Settings()
                             Else
@@ -893,7 +893,7 @@ Public Class Form1
         ' one.
         If (exit_seconds > 0) Then
             BoxTime.Refresh()
-            exit_seconds -= CUShort(1)
+            exit_seconds -= 1
         End If
         If (exit_seconds = 0) Then
             exitTimer.Enabled = False
@@ -1083,7 +1083,7 @@ Public Class Form1
         Dim disText As String
         Dim newFont As Font = New Font("tahoma", FontSize_Boxes, FontStyle.Regular)
         Dim newBrush As SolidBrush = New SolidBrush(Color.Red)
-        disText = ((CDbl(PressureValues(PressureIndex)) / y_axis_segment)).ToString("0.0")
+        disText = (PressureValues(PressureIndex) / y_axis_segment).ToString("0.0")
         e.Graphics.DrawString(disText, newFont, newBrush, x_box_offset_in, y_box_offset_in)
         newFont.Dispose()
         newBrush.Dispose()
@@ -1206,7 +1206,7 @@ Public Class Form1
         PrgBarLength = CUShort(x_pix_max \ 4) 'PrgBarLength always based on screensize
         PrgBarMaxVal = CUShort(PrgBarLength - 2)
         StatusBar.Location = New Point(x_pix_offset + x_axis - PrgBarLength + 1, 7)
-        StatusBar.Size = New Size(CInt(PrgBarLength), CInt(PrgBarHeight))
+        StatusBar.Size = New Size(PrgBarLength, PrgBarHeight)
         BitBargraphBar()
         statusTimer.Interval = (5000 \ PrgBarMaxVal) 'id est= 60sec/4 = 0.25 minit. e.g. 82-2 = 80 cycli/lines *50 msecs = 4.063 secs /cycle.  5sec fine
     End Sub
