@@ -1055,7 +1055,7 @@ Public Class Form1
         Panel1.Hide()
         BoxStatus.Show()
     End Sub
-    Private Sub PictureBox7_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles CrossBox.MouseDown
+    Private Sub CrossBox_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles CrossBox.MouseDown
         Panel1.Hide()
         BoxStatus.Show()
     End Sub
@@ -1305,7 +1305,7 @@ Public Class Form1
             OnTopButton.Text = "offTOP"
         End If
     End Sub
-    Private Sub SerialPort1_ErrorReceived(ByVal sender As System.Object, ByVal e As System.IO.Ports.SerialErrorReceivedEventArgs) Handles BLTSerialPort.ErrorReceived
+    Private Sub BLTSerialPort_ErrorReceived(ByVal sender As System.Object, ByVal e As System.IO.Ports.SerialErrorReceivedEventArgs) Handles BLTSerialPort.ErrorReceived
 
     End Sub
     Private Sub PrintButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PrintButton.Click
